@@ -217,17 +217,17 @@ Public Class ImageClass
 
 
         Catch ex As Exception
-            End
+            Throw
+        Finally
+            ' The cleanup runs whether or not an exception occurred; the exception then goes on to
+            ' the caller.
+            If Not btm Is Nothing Then btm.Dispose()
+            If Not btm1 Is Nothing Then btm1.Dispose()
+            If Not btm2 Is Nothing Then btm2.Dispose()
+            If Not btm3 Is Nothing Then btm3.Dispose()
+            If Not g Is Nothing Then g.Dispose()
+            If Not Form1.PictureBox1.Image Is Nothing Then Form1.PictureBox1.Image.Dispose()
         End Try
-
-        ' Any exception ends the application through End, so this cleanup runs only when no
-        ' exception occurred.
-        If Not btm Is Nothing Then btm.Dispose()
-        If Not btm1 Is Nothing Then btm1.Dispose()
-        If Not btm2 Is Nothing Then btm2.Dispose()
-        If Not btm3 Is Nothing Then btm3.Dispose()
-        If Not g Is Nothing Then g.Dispose()
-        If Not Form1.PictureBox1.Image Is Nothing Then Form1.PictureBox1.Image.Dispose()
 
     End Sub
 

@@ -71,21 +71,22 @@ Public Class ImageClassTests
         Assert.False(File.Exists(Resize(src, 20, 10, 4, ".PNG")))
     End Sub
 
-    ' End in ResizeImage ends the whole process, so the program runs as a child here.
-    Private Sub Start(src As String, out As String)
+    ' The program runs as a child here, as a user starts it.
+    Private Function Start(src As String, out As String) As Integer
         Dim exe = GetType(ImageClass).Assembly.Location
         Using p = Process.Start(New ProcessStartInfo("mono", $"""{exe}"" ""{src}"" ""{out}"" 100 100 0 .png") With {.UseShellExecute = False})
             Assert.True(p.WaitForExit(60000))
+            Return p.ExitCode
         End Using
-    End Sub
+    End Function
 
     <Fact>
-    Public Sub StartsFromTheCommandLineAndEndsOnAMissingInput()
+    Public Sub StartsFromTheCommandLineAndFailsOnAMissingInput()
         Dim out = Path.Combine(dir, "start.png")
-        Start(Halves(400, 200), out)
+        Assert.Equal(0, Start(Halves(400, 200), out))
         Assert.Equal(New Size(100, 50), SizeOf(out))
         out = Path.Combine(dir, "missing.png")
-        Start(Path.Combine(dir, "none.png"), out)
+        Assert.NotEqual(0, Start(Path.Combine(dir, "none.png"), out))
         Assert.False(File.Exists(out))
     End Sub
 
