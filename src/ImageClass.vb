@@ -8,7 +8,6 @@ Imports System.Drawing.Imaging
 ''' extension such as ".png".
 ''' </summary>
 Public Class ImageClass
-    ' namespace Complete_Mobile_Media_Converter
     Public width As Integer
     Public height As Integer
     Public format As String
@@ -82,10 +81,8 @@ Public Class ImageClass
             End If
 
             If type = "1" Or type = "2" Or type = "3" Then
-                Dim factor As Double
 
-
-                Dim dr, drh, drw, drwh As Double
+                Dim dr, drwh As Double
                 Dim rectangle As Boolean
                 Dim deltadr As Integer
 
