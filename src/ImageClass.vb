@@ -213,8 +213,6 @@ Public Class ImageClass
             End If
 
 
-        Catch ex As Exception
-            Throw
         Finally
             ' The cleanup runs whether or not an exception occurred; the exception then goes on to
             ' the caller.
