@@ -34,7 +34,7 @@ Public Class ImageClass
             Dim x, y As Integer
 
 
-            If type = "0" Then
+            If type = 0 Then
                 Dim factor As Double
 
                 If btm.Width >= btm.Height Then
@@ -80,7 +80,7 @@ Public Class ImageClass
 
             End If
 
-            If type = "1" Or type = "2" Or type = "3" Then
+            If type = 1 Or type = 2 Or type = 3 Then
 
                 Dim dr, drwh As Double
                 Dim rectangle As Boolean
@@ -119,7 +119,7 @@ Public Class ImageClass
 
                 Dim pixelRectS As New Rectangle
 
-                If type = "1" Then
+                If type = 1 Then
 
                     ' Type 1 keeps the right or bottom part of the source.
                     If rectangle = True Then
@@ -134,7 +134,7 @@ Public Class ImageClass
                         pixelRectS.Width = btm.Width
                     End If
                 End If
-                If type = "2" Then
+                If type = 2 Then
 
                     ' Type 2 keeps the left or top part of the source.
                     If rectangle = True Then
@@ -149,7 +149,7 @@ Public Class ImageClass
                         pixelRectS.Width = btm.Width
                     End If
                 End If
-                If type = "3" Then
+                If type = 3 Then
 
                     If rectangle = True Then
                         ' "/" is floating division. With an odd deltadr the offset is rounded on
@@ -181,7 +181,7 @@ Public Class ImageClass
 
             End If
 
-            If type = "4" Then
+            If type = 4 Then
                 Form1.PictureBox1.Width = width
                 Form1.PictureBox1.Height = height
                 x = 0
