@@ -115,7 +115,7 @@ Public Class ImageClass
 
                 ' Equal ratios skip the crop. The Double comparison is exact, so nearly equal
                 ' ratios still go through the crop.
-                If dr = drwh Then GoTo 1
+                If dr = drwh Then GoTo SkipCrop
 
                 Dim pixelRectS As New Rectangle
 
@@ -173,7 +173,8 @@ Public Class ImageClass
                 g.DrawImage(btm1, 0, 0, pixelRectS, GraphicsUnit.Pixel)
                 Form1.PictureBox1.Image = btm2
 
-1:              Form1.PictureBox1.Width = width
+SkipCrop:
+                Form1.PictureBox1.Width = width
                 Form1.PictureBox1.Height = height
                 x = 0
                 y = 0
